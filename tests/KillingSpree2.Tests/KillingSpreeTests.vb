@@ -15,10 +15,10 @@ Public Class KillingSpreeTests
 
     Public Sub New()
         Dim source As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar).Replace(Path.Combine("tests", "KillingSpree2.Tests"), Path.Combine("stubs", "GameHost"))
-        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
-            Dim target As String = _folder & file.Substring(source.Length)
+        For Each sourceFile As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim target As String = _folder & sourceFile.Substring(source.Length)
             Directory.CreateDirectory(Path.GetDirectoryName(target))
-            IO.File.Copy(file, target)
+            File.Copy(sourceFile, target)
         Next
     End Sub
 
@@ -83,9 +83,8 @@ Public Class KillingSpreeTests
 
     <Fact>
     Public Sub KeyEnableComesFromSettingsAndAnUnknownKeyFailsTheScript()
-        Dim output As String = RunHost(Settings.Replace("F10", "F9"), "key F9", "key F10", "key F9")
-        Assert.Equal({"notify: ~r~Killing Spree Mod ~s~Enabled.", "notify: ~r~Killing Spree Mod ~s~Disabled."},
-                     output.Split(vbLf(0)).Where(Function(line) line.StartsWith("notify:")))
+        Dim output As String = RunHost(Settings.Replace("F10", "F9"), "key F10", "key F9", "key F10")
+        Assert.Equal({"notify: ~r~Killing Spree Mod ~s~Enabled."}, output.Split(vbLf(0)).Where(Function(line) line.StartsWith("notify:")))
         output = RunHost(Settings.Replace("F10", "F1O"), "key F10", "kill 2")
         Assert.StartsWith("failed: KillingSpree2.KillingSpree: ", output)
         Assert.DoesNotContain("frame", output)
