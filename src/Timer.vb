@@ -8,7 +8,7 @@ Public Class Timer
 
     Public Enabled As Boolean = False
     Public Waiter As Integer = 0
-    Private _interval As Integer
+    Private ReadOnly _interval As Integer
 
     ''' <summary>
     ''' The interval is in milliseconds.
