@@ -294,7 +294,7 @@ Public Class KillingSpree
         Native.Function.Call(Hash.SET_TEXT_SCALE, 1.0F, Scale)
         Native.Function.Call(Hash.SET_TEXT_COLOUR, color.R, color.G, color.B, color.A)
 
-        If Options.HasFlag(GTAFontStyleOptions.Outline) Then
+        If Options.HasFlag(GTAFontStyleOptions.DropShadow) Then
             Native.Function.Call(Hash.SET_TEXT_DROP_SHADOW)
         End If
 

@@ -23,6 +23,7 @@ Public Module Resources
     <Flags>
     Public Enum GTAFontStyleOptions
         Outline = 1
+        DropShadow = 2
     End Enum
 
     ''' <summary>
