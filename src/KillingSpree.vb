@@ -314,7 +314,7 @@ Public Class KillingSpree
         Native.Function.Call(Hash._SET_TEXT_ENTRY, "jamyfafi")
         Resources.PushBigString(Text)
         ' For example, (640, 100) becomes (0.5, about 0.139).
-        Native.Function.Call(Hash._DRAW_TEXT, Position.X / 1280.0F, Position.Y / 720.0F)
+        Native.Function.Call(Hash._DRAW_TEXT, Position.X / UI.WIDTH, Position.Y / UI.HEIGHT)
 
     End Sub
 
